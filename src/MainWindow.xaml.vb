@@ -433,7 +433,7 @@ Class MainWindow
                     End If
                 Next
                 idx = idx + 1
-                If idx >= tvwBirthYears.Items(0).items.count Then
+                If Not Result AndAlso idx >= tvwBirthYears.Items(0).items.count Then
                     Result = True
                     thisName = String.Empty
                 End If
@@ -458,7 +458,7 @@ Class MainWindow
 
         Try
             For Each actor In profile.Cast
-                If actor.DividerType = clsActor.eDividerType.cEpisodes Then
+                If actor.DividerType = clsActor.eDividerType.Episodes Then
                     result = True
                     Exit For
                 End If
@@ -466,7 +466,7 @@ Class MainWindow
 
             If Not result Then
                 For Each credit In profile.Crew
-                    If credit.DividerType = clsCredit.eDividerType.cEpisodes Then
+                    If credit.DividerType = clsCredit.eDividerType.Episodes Then
                         result = True
                         Exit For
                     End If
@@ -604,7 +604,7 @@ Class MainWindow
              My.Application.Info.DirectoryPath, "BirthYearView.chm")
             ' When the help file is absent nothing happens.
             If File.Exists(P) Then
-                Process.Start(P)
+                Process.Start(New ProcessStartInfo(P) With {.UseShellExecute = True})
             End If
 
         Catch ex As System.Exception
@@ -745,7 +745,7 @@ Class MainWindow
                 If clsSettings.HideHandled Then
                     CType(tvwBirthYears.SelectedItem,
                      TreeViewItem).Visibility =
-                     Windows.Visibility.Collapsed
+                     Visibility.Collapsed
                 End If
                 ChangeExclusion(CType(tvwBirthYears.SelectedItem,
                  TreeViewItem))
@@ -832,7 +832,7 @@ Class MainWindow
                  For lngIndex As Integer = 0 To m_Dict.Count - 1
                      objProgress.Report(lngIndex)
                      Dim profile = m_Dict.Values(lngIndex)
-                     For Each Actor In profile.Actors
+                     For Each Actor In profile.Cast
                          If Actor.BirthYear > 0 Then
                              If Actor.Uncredited Then
                                  AddPerson(Actor.FullName,
@@ -845,7 +845,7 @@ Class MainWindow
                              End If
                          End If
                      Next
-                     For Each Credit In profile.Credits
+                     For Each Credit In profile.Crew
                          If Credit.BirthYear > 0 Then
                              AddPerson(Credit.FullName,
                                        Credit.BirthYear,
@@ -885,7 +885,7 @@ Class MainWindow
                  For lngIndex As Integer = 0 To m_Dict.Count - 1
                      objProgress.Report(lngIndex)
                      Dim profile = m_Dict.Values(lngIndex)
-                     For Each Actor In profile.Actors
+                     For Each Actor In profile.Cast
                          If m_Names.ContainsKey(Actor.FullName) AndAlso
                           Actor.BirthYear = 0 Then
                              AddPerson(Actor.FullName,
@@ -893,7 +893,7 @@ Class MainWindow
                                        $"{profile.ID}|Actor")
                          End If
                      Next
-                     For Each Credit In profile.Credits
+                     For Each Credit In profile.Crew
                          If m_Names.ContainsKey(Credit.FullName) AndAlso
                           Credit.BirthYear = 0 Then
                              AddPerson(Credit.FullName,

@@ -13,7 +13,13 @@ Imports System.Net.NetworkInformation
 Public Class clsUpdate
 
     Shared dict As Dictionary(Of String, String)
-    Const VersionFile As String = "http://versions.example/Versions.txt"
+    ''' <summary>
+    ''' The base address is BIRTHYEARVIEW_SERVER, by default http://versions.example/.
+    ''' </summary>
+    Shared Function VersionFile() As String
+        Dim server = If(Environment.GetEnvironmentVariable("BIRTHYEARVIEW_SERVER"), "http://versions.example/")
+        Return $"{server.TrimEnd("/"c)}/Versions.txt"
+    End Function
 
     ''' <summary>
     ''' Returns empty when there is no network, the list cannot be read, the name is not listed, or

@@ -17,7 +17,7 @@ Partial Public Class winAbout
 
             ' Starting the URL opens it in the default browser; Handled keeps the hyperlink from
             ' navigating as well.
-            Process.Start(New ProcessStartInfo(e.Uri.AbsoluteUri))
+            Process.Start(New ProcessStartInfo(e.Uri.AbsoluteUri) With {.UseShellExecute = True})
 
             e.Handled = True
 

@@ -2,25 +2,25 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports ProfilerData
 
-Public Class winEpisodes
+Partial Public Class winEpisodes
 
     Private Const cAssistantEditor As String = "Assistant Editor"
     Private Const cProducer As String = "Producer"
     Private Const cCreativeProducer As String = "Creative Producer"
     Private Const cScriptWriter As String = "Script Writer"
 
-    Private mprofile As clsProfile
     Private m_Start As Integer
 
-    Public Sub New(profile As clsProfile, pid As String)
+    Public Sub New(profile As clsProfile, person As String)
 
         ' This call is required by the designer.
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        mprofile = profile
+        m_Profile = profile
+        m_Person = person
 
-        FillList(pid)
+        FillList(person)
 
     End Sub
 
@@ -37,15 +37,15 @@ Public Class winEpisodes
 
         Try
 
-            If Not String.IsNullOrEmpty(mprofile.SeriesTitle) Then
-                EpisodeTitles = mprofile.SeriesTitle
+            If Not String.IsNullOrEmpty(m_Profile.SeriesTitle) Then
+                EpisodeTitles = m_Profile.SeriesTitle
             Else
-                EpisodeTitles = mprofile.Title
+                EpisodeTitles = m_Profile.Title
             End If
             animProducerName = FindProducerOrCoDirector()
             animAssistantName = FindAssistantDirector()
 
-            For Each episode In mprofile.Episodes
+            For Each episode In m_Profile.Episodes
                 Const tab = " "
                 Dim subRows = New String((2) - 1) {}
 
@@ -147,9 +147,9 @@ Public Class winEpisodes
     End Function
 
     ''' <summary>
-    ''' Only crew entries with DividerType 0 are compared against the given credit names. A later
-    ''' match overwrites an earlier one, so the last matching entry in crew order is returned, or
-    ''' Nothing when none match.
+    ''' Only crew entries with DividerType 0 are compared, by their CreditSubtype, against the given
+    ''' credit names; Name holds the entry's FullName. A later match overwrites an earlier one, so
+    ''' the last matching entry in crew order is returned, or Nothing when none match.
     ''' </summary>
     Private Function FindFirstMatchingCredit(creditNames() As String) As ClsCreditInfo
         Dim myName As String
@@ -161,11 +161,11 @@ Public Class winEpisodes
             m_Start = 1
 
             While Not found And m_Start < 4
-                For Each titleCredit In mprofile.Crew
+                For Each titleCredit In m_Profile.Crew
                     If titleCredit.DividerType = 0 Then
                         myName = titleCredit.FullName
                         For Each creditName In creditNames
-                            If titleCredit.FullName = creditName Then
+                            If titleCredit.CreditSubtype = creditName Then
                                 info = New ClsCreditInfo("tl")
                                 info.Name = myName
                             End If

@@ -1,14 +1,8 @@
 Imports System.Windows
 
-Public Class winEpisodes
+Partial Public Class winEpisodes
     Private m_Profile As ProfilerData.clsProfile
     Private m_Person As String
-
-    Public Sub New(Profile As ProfilerData.clsProfile, Person As String)
-        InitializeComponent()
-        m_Profile = Profile
-        m_Person = Person
-    End Sub
 
     Private Sub winEpisodes_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
@@ -81,7 +75,7 @@ Public Class winEpisodes
 
     Private Sub AddToList(Episode As String, Role As String)
         Try
-            lstEpisodes.Items.Add($"Episode ""{Episode}"" as {Role}")
+            lstEpisodes.Items.Add(New ListViewItem() With {.Tag = m_Profile.ID, .Content = $"Episode ""{Episode}"" as {Role}"})
 
         Catch ex As Exception
             clsError.ShowError(ex)

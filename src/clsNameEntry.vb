@@ -1,0 +1,29 @@
+''' <summary>
+''' The credits of one name, as "profileID|credit type" values filed under their birth year.
+''' </summary>
+Public Class clsNameEntry
+
+    Private ReadOnly m_Name As String
+    Private ReadOnly m_PIDs As New SortedDictionary(Of Integer, List(Of String))
+
+    Public Sub New(name As String)
+        m_Name = name
+    End Sub
+
+    Public Sub AddPID(birthYear As Integer, pid As String)
+        If Not m_PIDs.ContainsKey(birthYear) Then m_PIDs.Add(birthYear, New List(Of String))
+        m_PIDs(birthYear).Add(pid)
+    End Sub
+
+    ''' <summary>
+    ''' The birth years in ascending order, so an unknown year, 0, comes first.
+    ''' </summary>
+    Public Function GetBYs() As List(Of Integer)
+        Return m_PIDs.Keys.ToList()
+    End Function
+
+    Public Function GetPIDs(birthYear As Integer) As List(Of String)
+        Return m_PIDs(birthYear)
+    End Function
+
+End Class
