@@ -16,7 +16,7 @@ Public Class clsUpdate
     ''' <summary>
     ''' The base address is BIRTHYEARVIEW_SERVER, by default http://versions.example/.
     ''' </summary>
-    Shared Function VersionFile() As String
+    Private Shared Function VersionFile() As String
         Dim server = If(Environment.GetEnvironmentVariable("BIRTHYEARVIEW_SERVER"), "http://versions.example/")
         Return $"{server.TrimEnd("/"c)}/Versions.txt"
     End Function
