@@ -1,24 +1,10 @@
 Public Class clsCredit
+    Inherits clsCastCrewEntry
 
-    Public Enum eDividerType
-        NoDivider = 0
-        Episodes
-        Group
-        EndDiv
-    End Enum
-
-    ''' <summary>
-    ''' For a divider its Caption.
-    ''' </summary>
-    Public Property FullName As String
-    Public Property BirthYear As Integer
     Public Property CreditSubtype As String
-    Public Property DividerType As eDividerType
 
     Friend Sub New(el As XElement)
-        FullName = FullNameOf(el)
-        DividerType = DividerTypeOf(el)
-        BirthYear = Val(el.@BirthYear)
+        MyBase.New(el)
         CreditSubtype = el.@CreditSubtype
     End Sub
 

@@ -3,11 +3,12 @@
 ''' </summary>
 Public Class clsNameEntry
 
-    Private ReadOnly m_Name As String
     Private ReadOnly m_PIDs As New SortedDictionary(Of Integer, List(Of String))
 
+    ''' <summary>
+    ''' The name is the entry's key in MainWindow's list, so the entry does not keep it.
+    ''' </summary>
     Public Sub New(name As String)
-        m_Name = name
     End Sub
 
     Public Sub AddPID(birthYear As Integer, pid As String)
