@@ -740,9 +740,11 @@ Class MainWindow
 
         Try
             If e.Key = Key.Delete Then
-                ' With HideHandled on, the node is hidden at once instead of waiting for a
-                ' rebuild.
-                If clsSettings.HideHandled Then
+                ' With HideHandled on, a name node that is being marked handled (its Tag still the
+                ' "Name=" string) is hidden at once instead of waiting for a rebuild.
+                If clsSettings.HideHandled AndAlso
+                 TypeOf CType(tvwBirthYears.SelectedItem, TreeViewItem).Tag Is String AndAlso
+                 CStr(CType(tvwBirthYears.SelectedItem, TreeViewItem).Tag).StartsWith(cNameTag) Then
                     CType(tvwBirthYears.SelectedItem,
                      TreeViewItem).Visibility =
                      Visibility.Collapsed

@@ -96,17 +96,19 @@ Public Class clsUpdate
                 Return False
             End Try
 
-            Dim reader As StreamReader = New StreamReader(stream)
+            ' Closing the reader closes the response stream as well.
+            Using reader As StreamReader = New StreamReader(stream)
 
-            Do While reader.Peek >= 0
-                ' Split() breaks on whitespace; only lines of exactly two words, name then
-                ' version, are kept.
-                Dim words As String() = reader.ReadLine.Split()
-                If words.Count = 2 Then
-                    dict.Add(words(0), words(1))
-                    Ok = True
-                End If
-            Loop
+                Do While reader.Peek >= 0
+                    ' Split() breaks on whitespace; only lines of exactly two words, name then
+                    ' version, are kept.
+                    Dim words As String() = reader.ReadLine.Split()
+                    If words.Count = 2 Then
+                        dict.Add(words(0), words(1))
+                        Ok = True
+                    End If
+                Loop
+            End Using
 
         Catch ex As Exception
             clsError.ShowError(ex)

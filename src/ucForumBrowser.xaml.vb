@@ -20,7 +20,8 @@ Public Class ucForumBrowser
 
         Try
 
-            ' Each lookup replaces the previous browser in the grid.
+            ' Each lookup replaces, and releases, the previous browser in the grid.
+            If m_iBrowser IsNot Nothing Then m_iBrowser.Dispose()
             m_iBrowser = New WebView2
   
             grdForum.Children.Clear()
@@ -85,10 +86,13 @@ Public Class ucForumBrowser
     End Sub
 
     ''' <summary>
-    ''' Regaining focus reloads the selected post.
+    ''' Regaining focus reloads the selected post. Focus taken by the browser itself, where the user
+    ''' may have navigated on, does not; nor does any before a name with posts is looked up.
     ''' </summary>
     Private Sub ucForumBrowser_GotFocus(sender As Object, e As RoutedEventArgs) Handles Me.GotFocus
-        BrowseToPage(m_PageNum)
+        If m_ByEntry IsNot Nothing AndAlso e.OriginalSource IsNot m_iBrowser Then
+            BrowseToPage(m_PageNum)
+        End If
     End Sub
 
 End Class

@@ -24,8 +24,8 @@ Public Class ucImdbBrowser
         Try
             m_Person = Person
 
-            ' A bare "&" would end the q parameter, so " & " is sent as " and ".
-            Dim address As String = String.Format("https://www.imdb.com/find/?%2Fs=tt&q={0}&ref_=nv_sr_sm", IMDbSearch.Replace(" & ", " and "))
+            ' " & " is sent as " and "; the text is escaped so that "&", "#", "+" and "%" stay in q.
+            Dim address As String = String.Format("https://www.imdb.com/find/?%2Fs=tt&q={0}&ref_=nv_sr_sm", Uri.EscapeDataString(IMDbSearch.Replace(" & ", " and ")))
             m_iBrowser.Source = New Uri(address)
 
         Catch ex As Exception

@@ -44,7 +44,7 @@ Public Class winError
         Try
             Dim Receiver = "developer@mail.example"
             Dim Subject = $"Error in {txtProgram.Text}"
-            Dim Body = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0ATime: {txtTime.Text}%0D%0AOS: {txtOS.Text}%0D%0A%0D%0A{txtError.Text.Replace(vbCrLf, "%0D%0A")}"
+            Dim Body = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0ATime: {txtTime.Text}%0D%0AOS: {txtOS.Text}%0D%0A%0D%0A{txtError.Text.Replace(vbLf, "%0D%0A")}"
             Dim URL = $"mailto:{Receiver}?subject={Subject}&body={Body}"
             System.Diagnostics.Process.Start(New ProcessStartInfo(URL) With {.UseShellExecute = True})
         Catch ex As Exception
