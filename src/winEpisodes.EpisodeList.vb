@@ -29,7 +29,7 @@ Partial Public Class winEpisodes
     ''' key. The key is ":Anim-Prod" or ":Anim-Ass" when the name equals the found producer or
     ''' assistant, otherwise ":".
     ''' </summary>
-    Private Sub FillList(pid As String)
+    Private Sub FillList(person As String)
         Dim EpisodeTitles As String
         Dim animProducerName As String
         Dim animAssistantName As String
@@ -46,16 +46,16 @@ Partial Public Class winEpisodes
             animAssistantName = FindAssistantDirector()
 
             For Each episode In m_Profile.Episodes
-                Const tab = " "
-                Dim subRows = New String((2) - 1) {}
+                Const separator = " "
+                Dim subRows = New String(1) {}
 
                 key = ":"
-                If pid = animProducerName Then
+                If person = animProducerName Then
                     key = ":Anim-Prod"
-                ElseIf pid = animAssistantName Then
+                ElseIf person = animAssistantName Then
                     key = ":Anim-Ass"
                 End If
-                subRows(1) = $"{tab & pid}{key}"
+                subRows(1) = $"{separator}{person}{key}"
                 subRows(0) = $"E{episode.EpisodeNumber}: {episode.Title}"
                 ' The episode ID in Tag is what a double click opens in the catalogue.
                 Dim item = New ListViewItem() With {.Tag = episode.ID, .Content = String.Join(String.Empty, subRows)}
@@ -107,13 +107,11 @@ Partial Public Class winEpisodes
     Private Function FindProducerOrCoDirector() As String
         Dim Names() As String = {cProducer, "Proucer", "Co-Director"}
         Dim info As ClsCreditInfo
-        Dim subRows() As String
 
         Try
             info = FindFirstMatchingCredit(Names)
             If Not IsNothing(info) Then
-                subRows = info.Name.Split("(")
-                Return subRows(0).Trim
+                Return info.Name.Split("(")(0).Trim
             End If
 
             Return "*** no Producer ***"
@@ -128,13 +126,11 @@ Partial Public Class winEpisodes
     Private Function FindAssistantDirector() As String
         Dim Names() As String = {cAssistantEditor, "Assistant Director"}
         Dim info As ClsCreditInfo
-        Dim subRows() As String
 
         Try
             info = FindFirstMatchingCredit(Names)
             If Not IsNothing(info) Then
-                subRows = info.Name.Split("(")
-                Return subRows(0).Trim
+                Return info.Name.Split("(")(0).Trim
             End If
 
             Return "*** no assistant ***"
@@ -147,12 +143,11 @@ Partial Public Class winEpisodes
     End Function
 
     ''' <summary>
-    ''' Only crew entries with DividerType 0 are compared, by their CreditSubtype, against the given
+    ''' Only non-divider crew entries are compared, by their CreditSubtype, against the given
     ''' credit names; Name holds the entry's FullName. A later match overwrites an earlier one, so
     ''' the last matching entry in crew order is returned, or Nothing when none match.
     ''' </summary>
     Private Function FindFirstMatchingCredit(creditNames() As String) As ClsCreditInfo
-        Dim myName As String
         Dim found As Boolean
         Dim info As ClsCreditInfo
 
@@ -162,12 +157,11 @@ Partial Public Class winEpisodes
 
             While Not found And m_Start < 4
                 For Each titleCredit In m_Profile.Crew
-                    If titleCredit.DividerType = 0 Then
-                        myName = titleCredit.FullName
+                    If titleCredit.DividerType = clsCredit.eDividerType.NoDivider Then
                         For Each creditName In creditNames
                             If titleCredit.CreditSubtype = creditName Then
                                 info = New ClsCreditInfo("tl")
-                                info.Name = myName
+                                info.Name = titleCredit.FullName
                             End If
                         Next
                     End If

@@ -7,7 +7,7 @@ Partial Public Class winEpisodes
     Private Sub winEpisodes_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             Dim Title = m_Profile.Title
-            Dim Year As String = m_Profile.ProductionYear
+            Dim Year = m_Profile.ProductionYear
 
             ' A year of zero means unknown, so it is left out of the title.
             If Year <> 0 Then
