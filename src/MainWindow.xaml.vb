@@ -55,7 +55,7 @@ Class MainWindow
 
                 m_objData = New ProData()
                 AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
 
                 txtShowProcessing.Text = "Loading the xml file"
                 pbarLoad.Value = 0
@@ -86,7 +86,7 @@ Class MainWindow
         End Try
     End Sub
 
-    Private Sub objData_RunWorkedCompleted(sender As Object,
+    Private Sub objData_RunWorkerCompleted(sender As Object,
      e As RunWorkerCompletedEventArgs)
         Try
 
@@ -142,8 +142,8 @@ Class MainWindow
             Dim thisEntry As clsNameEntry
             Dim thisNameKey As String
             Dim thisTVI As TreeViewItem
-            Dim thisTviSub1 As TreeViewItem
-            Dim thisTviSub2 As TreeViewItem
+            Dim thisTviBy As TreeViewItem
+            Dim thisTviTitle As TreeViewItem
             Dim nameHeader As String
             Dim rowHeader As String
 
@@ -173,14 +173,14 @@ Class MainWindow
 
                         For Each thisBy In thisEntry.GetBYs()
 
-                            thisTviSub1 = New TreeViewItem()
-                            thisTviSub1.Header = thisBy
+                            thisTviBy = New TreeViewItem()
+                            thisTviBy.Header = thisBy
                             If thisBy = 0 Then
-                                thisTviSub1.Header = cUnknown
+                                thisTviBy.Header = cUnknown
                             End If
-                            thisTviSub1.Tag = $"{cByTag}{thisBy}"
-                            thisTviSub1.IsExpanded = True
-                            thisTVI.Items.Add(thisTviSub1)
+                            thisTviBy.Tag = $"{cByTag}{thisBy}"
+                            thisTviBy.IsExpanded = True
+                            thisTVI.Items.Add(thisTviBy)
 
                             For Each thisPid In thisEntry.GetPIDs(thisBy)
                                 Dim PID As String = thisPid.Split("|")(0)
@@ -191,18 +191,16 @@ Class MainWindow
                                 ' Part Two" becomes "Series".
                                 Dim rowTitle As String = profile.Title.Split(":")(0)
                                 Dim rowYear As String = CStr(profile.ProductionYear)
-                                If CreditType.StartsWith("Uncredited") Then
-                                End If
-                                thisTviSub2 = New TreeViewItem()
+                                thisTviTitle = New TreeViewItem()
                                 rowHeader = $"{CreditType}: {rowTitle} ({rowYear})"
-                                thisTviSub2.Header = rowHeader
+                                thisTviTitle.Header = rowHeader
                                 ' The "|" directly after the prefix makes Split("|")(1) the
                                 ' profile ID whether or not the prefix was removed first. For
                                 ' "ID=|123|1999": the full tag splits into "ID=", "123", "1999",
                                 ' and after Substring into "", "123", "1999".
-                                thisTviSub2.Tag = $"{cIdTag}|{PID}|{rowYear}"
+                                thisTviTitle.Tag = $"{cIdTag}|{PID}|{rowYear}"
 
-                                thisTviSub1.Items.Add(thisTviSub2)
+                                thisTviBy.Items.Add(thisTviTitle)
                             Next
                         Next
 
@@ -328,7 +326,7 @@ Class MainWindow
     Private Sub cmnuEpisodes_Click(sender As Object, e As RoutedEventArgs) _
      Handles cmnuEpisodes.Click
 
-        Dim thisPid As String
+        Dim thisPerson As String
         Dim thisTitleId As String
 
         Try
@@ -338,10 +336,10 @@ Class MainWindow
             thisTitleId = CStr(CType(tvwBirthYears.SelectedItem, TreeViewItem).Tag).
              Substring(cIdTag.Length).Split("|")(1)
             ' The first part of FindPerson's result, the person's name, is passed on.
-            thisPid = FindPerson(CType(tvwBirthYears.SelectedItem, TreeViewItem)).Split("|")(0)
+            thisPerson = FindPerson(CType(tvwBirthYears.SelectedItem, TreeViewItem)).Split("|")(0)
 
             Dim profile = m_Dict(thisTitleId)
-            Dim win = New winEpisodes(profile, thisPid)
+            Dim win = New winEpisodes(profile, thisPerson)
             win.Owner = Me
             win.ShowDialog()
 
@@ -357,10 +355,9 @@ Class MainWindow
             Dim thisName As String
             Dim result As String
             Dim thisText As String
-            Dim thisNameEn As String
             Dim thisBy As String
-            Dim thisByEn As String
-            Dim thisTitle As String
+            Dim thisCreditType As String
+            Dim thisYear As String
 
             result = FindPerson(CType(tvwBirthYears.SelectedItem, _
              TreeViewItem))
@@ -370,14 +367,13 @@ Class MainWindow
             thisText = CStr(CType(tvwBirthYears.SelectedItem, _
              TreeViewItem).Header).Split({":"c}, 2)(1)
             ' Index 2 of the title tag is the production year.
-            thisTitle = CType(tvwBirthYears.SelectedItem, _
+            thisYear = CType(tvwBirthYears.SelectedItem, _
              TreeViewItem).Tag.split("|")(2)
-            thisNameEn = $"{thisText}"
-            ImdbBrowser.Lookup(thisNameEn, thisName)
-            tabImdb.Header = thisNameEn
+            ImdbBrowser.Lookup(thisText, thisName)
+            tabImdb.Header = thisText
 
             thisBy = result.Split("|")(1)
-            thisByEn = CType(tvwBirthYears.SelectedItem, _
+            thisCreditType = CType(tvwBirthYears.SelectedItem, _
              TreeViewItem).Header.split(":")(0)
             If thisBy = "0" Then
                 thisBy = cUnknown
@@ -385,7 +381,7 @@ Class MainWindow
             ' The forum list is queried only after BirthYearListLoaded reported success.
             If g_BirthYearLoaded Then
                 If ForumBrowser.Lookup(thisName) Then
-                    tabForum.Header = $"{thisName} ({thisBy}) {thisByEn}"
+                    tabForum.Header = $"{thisName} ({thisBy}) {thisCreditType}"
                 Else
                     tabForum.Header = $"{thisName} is not in BY-list"
                 End If
