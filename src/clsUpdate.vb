@@ -127,26 +127,26 @@ Public Class clsUpdate
         Try
 
             Dim Current As String() = CurrentVersion.Split(".")
-            Dim New1 As String() = dict(ProgName).Split(".")
+            Dim Listed As String() = dict(ProgName).Split(".")
 
             'Chk major
-            If CInt(Current(0)) > CInt(New1(0)) Then
+            If CInt(Current(0)) > CInt(Listed(0)) Then
                 Return False
-            ElseIf CInt(Current(0)) < CInt(New1(0)) Then
+            ElseIf CInt(Current(0)) < CInt(Listed(0)) Then
                 Return True
             End If
 
             'Check minor
-            If CInt(Current(1)) > CInt(New1(1)) Then
+            If CInt(Current(1)) > CInt(Listed(1)) Then
                 Return False
-            ElseIf CInt(Current(1)) < CInt(New1(1)) Then
+            ElseIf CInt(Current(1)) < CInt(Listed(1)) Then
                 Return True
             End If
 
             'Chk build
-            If CInt(Current(2)) > CInt(New1(2)) Then
+            If CInt(Current(2)) > CInt(Listed(2)) Then
                 Return False
-            ElseIf CInt(Current(2)) < CInt(New1(2)) Then
+            ElseIf CInt(Current(2)) < CInt(Listed(2)) Then
                 Return True
             End If
 
