@@ -30,7 +30,7 @@ Public Class ucForumBrowser
             spPages.Children.Clear()
 
             m_ByEntry = g_BirthYear.GetBirthYears(Name.ToLower)
-            If m_ByEntry Is Nothing = False Then
+            If m_ByEntry IsNot Nothing Then
                 ' Buttons appear only for more than one post. Tag is the zero-based URL index, so
                 ' "Post 1" opens URL(0).
                 If m_ByEntry.URL.Count > 1 Then

@@ -55,7 +55,7 @@ Public Class ucImdbBrowser
                 If LastNav = "Find" Then
                     ' ".../title/tt1/?ref_=x" becomes ".../title/tt1/fullcredits/?ref_=x". Without
                     ' "/?ref" the address is unchanged and the same page reloads.
-                    Dim newAddress As String = address.Replace("/?ref", String.Format("{0}{1}", "/fullcredits", "/?ref"))
+                    Dim newAddress As String = address.Replace("/?ref", "/fullcredits/?ref")
                     m_iBrowser.Source = New Uri(newAddress)
                 End If
                 LastNav = "Title"
